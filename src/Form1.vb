@@ -37,7 +37,6 @@ Public Class Form1
         End If
 
         SaveSettings()
-        Application.Exit()
     End Sub
 
     Private Sub btnAddfile_Click(sender As Object, e As EventArgs) Handles btnAddfile.Click
