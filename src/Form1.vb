@@ -209,6 +209,8 @@ Public Class Form1
     ''' reread from TextBox2 at every level.
     ''' </summary>
     Private Sub LoadFilesFromFolder(folderPath As String)
+        ' A subfolder's call finds isBusy set and leaves the reset below to the first call.
+        Dim isSubfolder = isBusy
         Try
             ProgressBar1.Visible = True
             btnStop.Enabled = True
@@ -230,9 +232,11 @@ Public Class Form1
         Catch ex As Exception
             ' Handle any exceptions that occur during the recursive call
         Finally
-            ProgressBar1.Visible = False
-            btnStop.Enabled = False
-            isBusy = False
+            If Not isSubfolder Then
+                ProgressBar1.Visible = False
+                btnStop.Enabled = False
+                isBusy = False
+            End If
         End Try
     End Sub
     Private Sub SaveSettings()
