@@ -89,7 +89,13 @@ Public Class Form1
     End Sub
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
         ' Used during testing
-
+        If lstFiles.SelectedIndex = -1 Then Exit Sub
+        Try
+            Form2.TextBox1.Text = FileDossier.AVI.viewAVI(folderNames(lstFiles.SelectedIndex + 1))
+            Form2.Show()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, "File Format", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
 
     Private Sub lstFiles_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles lstFiles.MouseDoubleClick

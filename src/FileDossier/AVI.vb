@@ -249,7 +249,7 @@ Module AVI
                             AVI_Stream.fccHandler = Space(4)
                             AVI_Stream.fccHandler = GetLocalString2(fst, 4)
                             For j = 1 To 4
-                                If Mid(AVI_Stream.fccHandler, j, 1) = " " Then Mid(AVI_Stream.fccHandler, j, 1) = " "
+                                If Mid(AVI_Stream.fccHandler, j, 1) = Chr(0) Then Mid(AVI_Stream.fccHandler, j, 1) = " "
                             Next
                             Total = Total & vbNewLine & "Handler           : " & AVI_Stream.fccHandler
                             AVI_Stream.dwFlags = fst.ReadInt32()
