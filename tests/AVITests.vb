@@ -26,7 +26,7 @@ Public Class AVITests
             "strf", 16, audioTag, 2S, 44100, 176400, 4S, 16S, "JUNK", 8, 0, 0,
             "JUNK", 4, 0,
             "LIST", 0, "movi", "00dc", 4, "abcd", "01wb", 2, 0S,
-            "idx1", 32, "00dc", &H1, 4, 4, "01wb", 0, 16, 2}
+            "idx1", 32, "00dc", &H10, 4, 4, "01wb", 0, 16, 2}
     End Function
 
     <Fact>

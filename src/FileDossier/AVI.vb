@@ -472,13 +472,13 @@ Module AVI
                             If t <> "Record" Then Total = Total & " " & Left(AVI_Old_Index.dwChunkId, 2)
 
                             AVI_Old_Index.dwFlags = fst.ReadInt32()
-                            ' Uses the same position rule: positions 32, 31 and 30 test &H1, &H2
-                            ' and &H4.
+                            ' Uses the same position rule: positions 28, 32 and 24 test &H10, &H1
+                            ' and &H100.
                             t = Convert.ToString(AVI_Old_Index.dwFlags, 2).PadLeft(32, "0")
                             t1 = "" 'Displays only if is Keyframe, Rec List, or No Timing
-                            If Mid(t, 32, 1) = "1" Then t1 = t1 & "       Key Frame" & vbNewLine 'Valid Keyframe
-                            If Mid(t, 31, 1) = "1" Then t1 = t1 & "       Rec List" & vbNewLine 'Rec List
-                            If Mid(t, 30, 1) = "1" Then t1 = t1 & "       No Timing" & vbNewLine 'No Timing
+                            If Mid(t, 28, 1) = "1" Then t1 = t1 & "       Key Frame" & vbNewLine 'Valid Keyframe
+                            If Mid(t, 32, 1) = "1" Then t1 = t1 & "       Rec List" & vbNewLine 'Rec List
+                            If Mid(t, 24, 1) = "1" Then t1 = t1 & "       No Timing" & vbNewLine 'No Timing
                             ' The placeholder has the same seven-space and newline shape as a real
                             ' entry, so the trimming below never gets a string shorter than nine
                             ' characters.
