@@ -15,9 +15,10 @@ Public Class AVITests
 
     ''' <summary>
     ''' A whole file: the main header, a vids and an auds stream, JUNK, movi and idx1. The RIFF and
-    ''' LIST sizes, which viewAVI only shows, are left 0.
+    ''' LIST sizes, which viewAVI only shows, are left 0. The audio chunk's data is padded to an
+    ''' even length.
     ''' </summary>
-    Friend Shared Function Sample(Optional flags As Integer = &H110, Optional audioTag As Short = 1) As Object()
+    Friend Shared Function Sample(Optional flags As Integer = &H110, Optional audioTag As Short = 1, Optional audioSize As Integer = 2) As Object()
         Return {"RIFF", 0, "AVI ",
             "LIST", 0, "hdrl", "avih", 56, 33333, 0, 0, flags, 2, 0, 2, 0, 320, 240, 1001, 30000, 0, 2,
             "LIST", 0, "strl", "strh", 56, "vids", "MJPG", 0, 0S, 0S, 0, 1001, 30000, 0, 2, 0, -1, 0, 0S, 0S, 320S, 240S,
@@ -25,8 +26,8 @@ Public Class AVITests
             "LIST", 0, "strl", "strh", 56, "auds", 0, 0, 0S, 0S, 0, 1, 44100, 0, 2, 0, -1, 4, 0S, 0S, 0S, 0S,
             "strf", 16, audioTag, 2S, 44100, 176400, 4S, 16S, "JUNK", 8, 0, 0,
             "JUNK", 4, 0,
-            "LIST", 0, "movi", "00dc", 4, "abcd", "01wb", 2, 0S,
-            "idx1", 32, "00dc", &H10, 4, 4, "01wb", 0, 16, 2}
+            "LIST", 0, "movi", "00dc", 4, "abcd", "01wb", audioSize, New String("x"c, audioSize + (audioSize And 1)),
+            "idx1", 32, "00dc", &H10, 4, 4, "01wb", 0, 16, audioSize}
     End Function
 
     <Fact>
@@ -41,6 +42,13 @@ Public Class AVITests
         Assert.Contains("Stream : Audio 01" & vbNewLine & "Chunk Data Size : 2", report)
         Assert.Contains("Stream : Compressed Video 00" & vbNewLine & "         Flags : Key Frame" & vbNewLine & "        Offset : 4", report)
         Assert.Contains("Stream : Audio 01" & vbNewLine & "         Flags : unknown" & vbNewLine & "        Offset : 16", report)
+    End Sub
+
+    <Fact>
+    Public Sub ViewAVI_OddSizedChunk_SkipsThePadByteAfterIt()
+        Dim report = FileDossier.AVI.viewAVI(WriteAvi(Sample(audioSize:=3)))
+        Assert.Contains("Chunk Data Size : 3" & vbNewLine & vbNewLine & vbNewLine & "Index 1", report)
+        Assert.Contains("Stream : Audio 01" & vbNewLine & "         Flags : unknown", report)
     End Sub
 
     <Fact>

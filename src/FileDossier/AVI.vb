@@ -412,7 +412,7 @@ Module AVI
 
                             k = fst.ReadInt32()
                             Total = Total & "Chunk Data Size : " & k.ToString & vbNewLine
-                            fst.BaseStream.Position += k
+                            fst.BaseStream.Position += k + (k And 1) ' Odd-sized data is followed by one pad byte
                         Loop
                         ' The loop has already read the four-character code that ended it.
                         ' Stepping back four bytes lets the outer loop read idx1 or LIST again and
@@ -434,7 +434,7 @@ Module AVI
                         Total = Total & "        Stream : " & t & " " & Left(Chunk_ID, 2) & vbNewLine
                         k = fst.ReadInt32()
                         Total = Total & "     Data Size : " & k.ToString
-                        fst.BaseStream.Position += k
+                        fst.BaseStream.Position += k + (k And 1)
                     End If
                 ElseIf List_Type = "JUNK" Then
                     ' JUNK data is skipped by its size without being shown.
