@@ -14,8 +14,8 @@ Public Class Form1
     ''' Both arrays are 1-based and kept parallel to lstFiles: list item k maps to slot k + 1, and
     ''' slot 0 stays empty. They are either empty or one longer than the item count.
     ''' </summary>
-    Private folderNames As String() = {}
-    Private folderNames2 As String() = {}
+    Private filePaths As String() = {}
+    Private directoryNames As String() = {}
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.Show()
@@ -55,7 +55,7 @@ Public Class Form1
                 lstFiles.Items.Clear()
                 ' Bounds of -1 give both arrays a length of 0, so the next add starts again at
                 ' slot 1.
-                ReDim folderNames(-1), folderNames2(-1)
+                ReDim filePaths(-1), directoryNames(-1)
                 ToolStripStatusLabel1.Text = ""
             End If
         End If
@@ -91,7 +91,7 @@ Public Class Form1
         ' Used during testing
         If lstFiles.SelectedIndex = -1 Then Exit Sub
         Try
-            Form2.TextBox1.Text = FileDossier.AVI.viewAVI(folderNames(lstFiles.SelectedIndex + 1))
+            Form2.TextBox1.Text = FileDossier.AVI.viewAVI(filePaths(lstFiles.SelectedIndex + 1))
             Form2.Show()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "File Format", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -101,7 +101,7 @@ Public Class Form1
     Private Sub lstFiles_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles lstFiles.MouseDoubleClick
         If lstFiles.Items.Count = 0 Then Exit Sub
         If e.Button <> MouseButtons.Left Then Return
-        Dim vFileToOpen = folderNames(lstFiles.SelectedIndex + 1)
+        Dim vFileToOpen = filePaths(lstFiles.SelectedIndex + 1)
         Diagnostics.Process.Start(vFileToOpen)
     End Sub
     Private Sub lstFiles_MouseMove(sender As Object, e As MouseEventArgs) Handles lstFiles.MouseMove
@@ -111,8 +111,8 @@ Public Class Form1
 
         ' Setting the tooltip only when the folder changes keeps it from being reset on every
         ' mouse move.
-        If ToolTip1.GetToolTip(lstFiles) <> folderNames2(index + 1) Then
-            ToolTip1.SetToolTip(lstFiles, folderNames2(index + 1))
+        If ToolTip1.GetToolTip(lstFiles) <> directoryNames(index + 1) Then
+            ToolTip1.SetToolTip(lstFiles, directoryNames(index + 1))
         End If
     End Sub
     Private Sub lstFiles_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lstFiles.SelectedIndexChanged
@@ -137,13 +137,13 @@ Public Class Form1
         isBusy = False
     End Sub
     Private Sub StartProcessing()
-        Dim vIndex = lstFiles.SelectedIndex + 1 ' Adjust index for folderNames array
-        If vIndex < 0 OrElse vIndex >= folderNames.Length Then
+        Dim vIndex = lstFiles.SelectedIndex + 1 ' Adjust index for filePaths array
+        If vIndex < 0 OrElse vIndex >= filePaths.Length Then
             MessageBox.Show("Invalid selection.")
             Exit Sub
         End If
 
-        Dim vFileSelected = folderNames(vIndex)
+        Dim vFileSelected = filePaths(vIndex)
         If Not My.Computer.FileSystem.FileExists(vFileSelected) Then
             MessageBox.Show("File Not Found: " & vFileSelected)
             Exit Sub
@@ -189,12 +189,12 @@ Public Class Form1
             For Each vFileName In TfileNames
                 ' Duplicates are skipped by exact full-path match, so the same path is never
                 ' listed twice.
-                If folderNames.Contains(vFileName) Then Continue For
+                If filePaths.Contains(vFileName) Then Continue For
                 Dim vFileInfo = New FileInfo(vFileName)
-                ReDim Preserve folderNames(i + 1)
-                ReDim Preserve folderNames2(i + 1)
-                folderNames(i + 1) = vFileName
-                folderNames2(i + 1) = vFileInfo.DirectoryName
+                ReDim Preserve filePaths(i + 1)
+                ReDim Preserve directoryNames(i + 1)
+                filePaths(i + 1) = vFileName
+                directoryNames(i + 1) = vFileInfo.DirectoryName
 
                 lstFiles.Items.Add(vFileInfo.Name)
                 i += 1
