@@ -48,13 +48,13 @@ Module AVI
         Friend dwSuggestedBufferSize As Integer
         Friend dwQuality As Integer
         Friend dwSampleSize As Integer
-        Friend rcFrame As rcFrame1
+        Friend rcFrame As Frame_Rectangle
     End Structure
 
     ''' <summary>
     ''' Four Shorts, eight bytes, read in left, top, right, bottom order.
     ''' </summary>
-    Private Structure rcFrame1
+    Private Structure Frame_Rectangle
         Friend left As Short
         Friend top As Short
         Friend right As Short
@@ -106,7 +106,7 @@ Module AVI
     ''' missing bytes stay zero and decode as NUL characters, which match none of the codes compared
     ''' against. Encoding.Default is the system ANSI code page.
     ''' </summary>
-    Public Function GetLocalString2(tReader As BinaryReader, length As Integer) As String
+    Public Function GetLocalString(tReader As BinaryReader, length As Integer) As String
         Dim t1(length - 1) As Byte, x1 As String
         tReader.Read(t1, 0, length)
         x1 = Text.Encoding.Default.GetString(t1)
@@ -117,7 +117,7 @@ Module AVI
     ''' Builds the report as one string, appending sections in file order. Returns "unknown AVI"
     ''' alone when an audio stream has a format tag other than 0 or 1.
     ''' </summary>
-    Public Function viewAVI(File1 As String) As String
+    Public Function viewAVI(fileName As String) As String
         Dim RIFF As New RIFF_Header
         Dim LISTH As New LIST_Header
         Dim AVI_Main As New AVI_Main_Header
@@ -136,15 +136,15 @@ Module AVI
 
         ' Opened read-only and shared for reading. Exceptions from the reads propagate out of
         ' viewAVI once the file is closed.
-        fst = New BinaryReader(File.Open(File1, FileMode.Open, FileAccess.Read, FileShare.Read), System.Text.Encoding.Default)
+        fst = New BinaryReader(File.Open(fileName, FileMode.Open, FileAccess.Read, FileShare.Read), System.Text.Encoding.Default)
         Try
 
             Total = "Audio Video Interleave"
             AVI_Stream.dataType = ""
             ' The RIFF and AVI codes are shown but not checked, so any file is walked the same way.
-            RIFF.fcc = GetLocalString2(fst, 4)
+            RIFF.fcc = GetLocalString(fst, 4)
             RIFF.dataSize = fst.ReadInt32()
-            RIFF.fileType = GetLocalString2(fst, 4)
+            RIFF.fileType = GetLocalString(fst, 4)
 
             Total = Total & vbNewLine & vbNewLine & "RIFF code      : " & RIFF.fcc & vbNewLine
             Total = Total & "File Data Size : " & RIFF.dataSize.ToString & vbNewLine
@@ -155,19 +155,19 @@ Module AVI
                 ' the next pass instead: the code read there matches none of the names and reaches the
                 ' final Else.
                 If fst.BaseStream.Position() <> fst.BaseStream.Length() Then
-                    List_Type = GetLocalString2(fst, 4)
+                    List_Type = GetLocalString(fst, 4)
                     ' The list size is only displayed and never used to skip. The loop steps into the
                     ' list instead, so lists nested inside hdrl, such as each strl, are met as the
                     ' next four-character code on a later pass.
                     If List_Type = "LIST" Then
                         LISTH.dataSize = fst.ReadInt32()
                         Total = Total & vbNewLine & vbNewLine & "LIST Data Size : " & LISTH.dataSize.ToString & vbNewLine
-                        LISTH.fileType = GetLocalString2(fst, 4)
+                        LISTH.fileType = GetLocalString(fst, 4)
                         Total = Total & "LIST Type      : " & LISTH.fileType & vbNewLine
                         ' Only the first chunk of hdrl is read here, and only avih is decoded. The
                         ' strl lists that follow are reached through the outer loop.
                         If LISTH.fileType = "hdrl" Then
-                            Chunk_ID = GetLocalString2(fst, 4)
+                            Chunk_ID = GetLocalString(fst, 4)
                             Total = Total & "     CHUNK     : " & Chunk_ID & vbNewLine
                             If Chunk_ID = "avih" Then
                                 ' cb is followed by fourteen Integers, 56 bytes, and the next code is
@@ -237,7 +237,7 @@ Module AVI
                                 Total = Total & vbNewLine & "Length            : " & AVI_Main.dwLength.ToString
                             End If
                         ElseIf LISTH.fileType = "strl" Then
-                            Chunk_ID = GetLocalString2(fst, 4)
+                            Chunk_ID = GetLocalString(fst, 4)
                             Total = Total & "     CHUNK     : " & Chunk_ID & vbNewLine
                             ' The fields below take 56 bytes after cb, ending with four Shorts for
                             ' rcFrame.
@@ -245,10 +245,10 @@ Module AVI
                                 AVI_Stream.cb = fst.ReadInt32()
                                 Total = Total & vbNewLine & "Header Size       : " & AVI_Stream.cb.ToString
                                 AVI_Stream.dataType = Space(4)
-                                AVI_Stream.dataType = GetLocalString2(fst, 4)
+                                AVI_Stream.dataType = GetLocalString(fst, 4)
                                 Total = Total & vbNewLine & "Data Type         : " & AVI_Stream.dataType
                                 AVI_Stream.fccHandler = Space(4)
-                                AVI_Stream.fccHandler = GetLocalString2(fst, 4)
+                                AVI_Stream.fccHandler = GetLocalString(fst, 4)
                                 For j = 1 To 4
                                     If Mid(AVI_Stream.fccHandler, j, 1) = Chr(0) Then Mid(AVI_Stream.fccHandler, j, 1) = " "
                                 Next
@@ -306,7 +306,7 @@ Module AVI
                             End If
                             ' strf is read straight after the strh fields, whether or not the previous
                             ' code was strh. The strh size cb is not used to move the reader.
-                            Chunk_ID = GetLocalString2(fst, 4)
+                            Chunk_ID = GetLocalString(fst, 4)
                             If Chunk_ID = "strf" Then
                                 Total = Total & vbNewLine & vbNewLine & "     CHUNK     : " & Chunk_ID & vbNewLine
                                 AVI_Stream_Format.cb = fst.ReadInt32()
@@ -322,7 +322,7 @@ Module AVI
                                     AVI_Stream_Format.Planes = fst.ReadUInt16()
                                     AVI_Stream_Format.BitCount = fst.ReadUInt16()
                                     AVI_Stream_Format.Compression = Space(4)
-                                    AVI_Stream_Format.Compression = GetLocalString2(fst, 4)
+                                    AVI_Stream_Format.Compression = GetLocalString(fst, 4)
                                     Total = Total & vbNewLine & "Bitmap Header Size : " & AVI_Stream_Format.HeaderSize.ToString
                                     Total = Total & vbNewLine & "Bitmap Size        : " & AVI_Stream_Format.Width.ToString & " x " & AVI_Stream_Format.Height.ToString
                                     Total = Total & vbNewLine & "Planes             : " & AVI_Stream_Format.Planes.ToString
@@ -361,7 +361,7 @@ Module AVI
                                     Audio_Stream_Format.wBitsPerSample = fst.ReadInt16()
 
                                     Audio_Stream_Format.chunk = Space(4)
-                                    Audio_Stream_Format.chunk = GetLocalString2(fst, 4)
+                                    Audio_Stream_Format.chunk = GetLocalString(fst, 4)
                                     Audio_Stream_Format.cSize = fst.ReadInt32()
                                     Audio_Stream_Format.unknown1 = fst.ReadInt32()
                                     Audio_Stream_Format.unknown2 = fst.ReadInt32()
@@ -395,7 +395,7 @@ Module AVI
                             ' code give the type and the first two the stream number, so "00dc" shows
                             ' as "DIB Compressed 00".
                             Do While True
-                                Chunk_ID = GetLocalString2(fst, 4)
+                                Chunk_ID = GetLocalString(fst, 4)
                                 If Chunk_ID = "idx1" Or Chunk_ID = "LIST" Then Exit Do
                                 Total = Total & "     CHUNK     : " & Chunk_ID & vbNewLine
                                 t = ""
@@ -422,7 +422,7 @@ Module AVI
                         ElseIf LISTH.fileType = "rec " Then
                             ' Shows one chunk of the record list and skips its data. Whatever code
                             ' follows is read by the outer loop.
-                            Chunk_ID = GetLocalString2(fst, 4)
+                            Chunk_ID = GetLocalString(fst, 4)
                             t = ""
                             Select Case Right(Chunk_ID, 2)
                                 Case "wb"
@@ -453,7 +453,7 @@ Module AVI
                         Total = Total & "     Data Size : " & AVI_Old_Index.cb.ToString & vbNewLine & vbNewLine
                         Do While True
                             If fst.BaseStream.Position < fst.BaseStream.Length Then
-                                AVI_Old_Index.dwChunkId = GetLocalString2(fst, 4)
+                                AVI_Old_Index.dwChunkId = GetLocalString(fst, 4)
                                 t = ""
                                 Select Case Right(AVI_Old_Index.dwChunkId, 2)
                                     Case "wb"
