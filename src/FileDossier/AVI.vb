@@ -107,10 +107,9 @@ Module AVI
     ''' against. Encoding.Default is the system ANSI code page.
     ''' </summary>
     Public Function GetLocalString(tReader As BinaryReader, length As Integer) As String
-        Dim t1(length - 1) As Byte, x1 As String
+        Dim t1(length - 1) As Byte
         tReader.Read(t1, 0, length)
-        x1 = Text.Encoding.Default.GetString(t1)
-        Return x1
+        Return Text.Encoding.Default.GetString(t1)
     End Function
 
     ''' <summary>
@@ -504,8 +503,6 @@ Module AVI
                     Exit Do
                 End If
             Loop
-            k = Len(Total)
-            j = 1
         Finally
             fst.Close()
         End Try
